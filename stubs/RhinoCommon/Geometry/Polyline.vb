@@ -1,0 +1,84 @@
+' Stand-in for the host kernel's Rhino.Geometry.Polyline, written from its callers.
+Namespace Rhino.Geometry
+    Public Class Polyline
+        Inherits Rhino.Collections.Point3dList
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(initialCapacity As Integer)
+            MyBase.New(initialCapacity)
+        End Sub
+
+        Public Sub New(collection As IEnumerable(Of Point3d))
+            MyBase.New(collection)
+        End Sub
+
+        Public Overloads Sub Add(x As Double, y As Double, z As Double)
+            Add(New Point3d(x, y, z))
+        End Sub
+
+        ''' <summary>At least 4 points with the last equal to the first.</summary>
+        Public ReadOnly Property IsClosed As Boolean
+            Get
+                Return Count >= 4 AndAlso Me(0).DistanceTo(Me(Count - 1)) <= RhinoMath.ZeroTolerance
+            End Get
+        End Property
+
+        ''' <summary>At least 2 valid points and a non-zero length.</summary>
+        Public ReadOnly Property IsValid As Boolean
+            Get
+                Return Count >= 2 AndAlso m_items.All(Function(p) p.IsValid) AndAlso Length > 0
+            End Get
+        End Property
+
+        Public ReadOnly Property SegmentCount As Integer
+            Get
+                Return Math.Max(0, Count - 1)
+            End Get
+        End Property
+
+        Public Function SegmentAt(index As Integer) As Line
+            Return New Line(Me(index), Me(index + 1))
+        End Function
+
+        Public ReadOnly Property Length As Double
+            Get
+                Dim s = 0.0
+                For i = 1 To Count - 1
+                    s += Me(i - 1).DistanceTo(Me(i))
+                Next
+                Return s
+            End Get
+        End Property
+
+        ''' <summary>Removes points closer than tolerance to the previous kept point; the last point
+        ''' is kept (replacing the previous kept one when they are close). Returns the number removed.</summary>
+        Public Function DeleteShortSegments(tolerance As Double) As Integer
+            If Count < 2 Then Return 0
+            Dim kept As New List(Of Point3d) From {Me(0)}
+            For i = 1 To Count - 1
+                If Me(i).DistanceTo(kept(kept.Count - 1)) > tolerance Then
+                    kept.Add(Me(i))
+                ElseIf i = Count - 1 AndAlso kept.Count > 1 Then
+                    kept(kept.Count - 1) = Me(i)
+                End If
+            Next
+            Dim removed = Count - kept.Count
+            m_items.Clear()
+            m_items.AddRange(kept)
+            Return removed
+        End Function
+
+        Public Function Transform(xform As Rhino.Geometry.Transform) As Boolean
+            For i = 0 To Count - 1
+                Me(i) = xform * Me(i)
+            Next
+            Return xform.IsValid
+        End Function
+
+        Public Function Duplicate() As Polyline
+            Return New Polyline(Me)
+        End Function
+    End Class
+End Namespace
