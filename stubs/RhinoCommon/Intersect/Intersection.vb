@@ -1,0 +1,183 @@
+' Stand-in for the host kernel's Rhino.Geometry.Intersect.Intersection (line, plane and curve part), written from its callers.
+Imports Rhino.Geometry
+
+Namespace Rhino.Geometry.Intersect
+    Partial Public NotInheritable Class Intersection
+        Private Sub New()
+        End Sub
+
+        ''' <summary>t is the line parameter (0 at From, 1 at To) where the infinite line crosses the
+        ''' plane. False when they are parallel.</summary>
+        Public Shared Function LinePlane(line As Line, plane As Plane, ByRef t As Double) As Boolean
+            Dim d = line.Direction
+            Dim n = plane.ZAxis
+            Dim dn = d * n
+            If Math.Abs(dn) <= RhinoMath.ZeroTolerance * d.Length * n.Length Then Return False
+            t = ((plane.Origin - line.From) * n) / dn
+            Return True
+        End Function
+
+        ''' <summary>The common line, a unit segment starting at the point nearest planeA's origin.
+        ''' False when the planes are parallel.</summary>
+        Public Shared Function PlanePlane(planeA As Plane, planeB As Plane, ByRef intersectionLine As Line) As Boolean
+            Dim na = planeA.ZAxis, nb = planeB.ZAxis
+            Dim u = Vector3d.CrossProduct(na, nb)
+            Dim u2 = u.SquareLength
+            If u2 <= RhinoMath.SqrtEpsilon * RhinoMath.SqrtEpsilon * na.SquareLength * nb.SquareLength Then Return False
+            Dim p = planeA.Origin + ((nb * (planeB.Origin - planeA.Origin)) / u2) * Vector3d.CrossProduct(u, na)
+            intersectionLine = New Line(p, u / Math.Sqrt(u2))
+            Return True
+        End Function
+
+        ''' <summary>Crossings of a line curve (curveA) with a line, polyline, arc or poly curve made of
+        ''' those (curveB), sorted by ParameterA. A collinear overlap gives events at its two ends.</summary>
+        Public Shared Function CurveCurve(curveA As Curve, curveB As Curve, tolerance As Double, overlapTolerance As Double) As CurveIntersections
+            Dim events As New List(Of IntersectionEvent)()
+            Dim la = TryCast(curveA, LineCurve)
+            If la IsNot Nothing AndAlso curveB IsNot Nothing Then
+                tolerance = Math.Max(tolerance, RhinoMath.ZeroTolerance)
+                Pieces(curveB, Function(t) t, la.Line, tolerance, events)
+                events.Sort(Function(x, y) x.ParameterA.CompareTo(y.ParameterA))
+                ' Hits at a shared vertex (or at the seam of a closed curve) are found twice.
+                For i = events.Count - 1 To 1 Step -1
+                    If events(i).ParameterA - events(i - 1).ParameterA <= tolerance AndAlso
+                       events(i).PointB.DistanceTo(events(i - 1).PointB) <= tolerance Then events.RemoveAt(i)
+                Next
+            End If
+            Return New CurveIntersections(events)
+        End Function
+
+        ' Splits c into line and arc pieces; map turns a piece's own parameter into c's parameter.
+        Private Shared Sub Pieces(c As Curve, map As Func(Of Double, Double), a As Line, tol As Double, events As List(Of IntersectionEvent))
+            If TypeOf c Is LineCurve Then
+                Dim b = DirectCast(c, LineCurve).Line, l = b.Length
+                LineLine(a, b, tol, Function(s) map(s * l), events)
+            ElseIf TypeOf c Is PolylineCurve Then
+                Dim pl = DirectCast(c, PolylineCurve).ToPolyline()
+                For i = 0 To pl.SegmentCount - 1
+                    Dim k = i
+                    LineLine(a, pl.SegmentAt(i), tol, Function(s) map(k + s), events)
+                Next
+            ElseIf TypeOf c Is ArcCurve Then
+                LineArc(a, DirectCast(c, ArcCurve).Arc, tol, map, events)
+            ElseIf TypeOf c Is PolyCurve Then
+                Dim pc = DirectCast(c, PolyCurve)
+                For i = 0 To pc.SegmentCount - 1
+                    Dim k = i, d = pc.SegmentCurve(i).Domain
+                    Pieces(pc.SegmentCurve(i), Function(t) map(k + d.NormalizedParameterAt(t)), a, tol, events)
+                Next
+            End If
+        End Sub
+
+        ' Adds an event for line parameters s on a and t on b, each 0..1, if both lie on the segments
+        ' (within tol) and the points are within tol.
+        Private Shared Sub AddHit(a As Line, s As Double, b As Line, t As Double, tol As Double, mapB As Func(Of Double, Double), events As List(Of IntersectionEvent))
+            Dim la = a.Length, lb = b.Length
+            If s * la < -tol OrElse (s - 1) * la > tol OrElse t * lb < -tol OrElse (t - 1) * lb > tol Then Return
+            s = Math.Max(0, Math.Min(1, s)) : t = Math.Max(0, Math.Min(1, t))
+            Dim pa = a.PointAt(s), pb = b.PointAt(t)
+            If pa.DistanceTo(pb) > tol Then Return
+            events.Add(New IntersectionEvent With {.ParameterA = s * la, .ParameterB = mapB(t), .PointA = pa, .PointB = pb})
+        End Sub
+
+        Private Shared Sub LineLine(a As Line, b As Line, tol As Double, mapB As Func(Of Double, Double), events As List(Of IntersectionEvent))
+            Dim d = a.Direction, e = b.Direction, w = a.From - b.From
+            Dim dd = d * d, de = d * e, ee = e * e
+            If dd = 0 OrElse ee = 0 Then Return
+            Dim den = dd * ee - de * de
+            If den > RhinoMath.ZeroTolerance * dd * ee Then
+                AddHit(a, (de * (e * w) - ee * (d * w)) / den, b, (dd * (e * w) - de * (d * w)) / den, tol, mapB, events)
+                Return
+            End If
+            ' Parallel: if collinear within tol, report both ends of the overlap.
+            Dim s0 = a.ClosestParameter(b.From), s1 = a.ClosestParameter(b.To)
+            If a.PointAt(s0).DistanceTo(b.From) > tol Then Return
+            Dim lo = Math.Max(0, Math.Min(s0, s1)), hi = Math.Min(1, Math.Max(s0, s1))
+            For Each s In If(hi - lo > RhinoMath.ZeroTolerance, {lo, hi}, {lo})
+                AddHit(a, s, b, b.ClosestParameter(a.PointAt(s)), tol, mapB, events)
+            Next
+        End Sub
+
+        Private Shared Sub LineArc(a As Line, arc As Arc, tol As Double, mapB As Func(Of Double, Double), events As List(Of IntersectionEvent))
+            If Not arc.IsValid Then Return
+            Dim pl = arc.Plane, r = arc.Radius
+            Dim d = a.Direction
+            Dim h0 = pl.DistanceTo(a.From), h1 = pl.DistanceTo(a.To)
+            Dim cands As New List(Of Double)()
+            If Math.Abs(h0) <= tol AndAlso Math.Abs(h1) <= tol Then
+                ' In the arc's plane: circle against the line in plane coordinates.
+                Dim u0, v0, u1, v1 As Double
+                pl.ClosestParameter(a.From, u0, v0)
+                pl.ClosestParameter(a.To, u1, v1)
+                Dim du = u1 - u0, dv = v1 - v0, q = du * du + dv * dv
+                If q = 0 Then Return
+                Dim sm = -(u0 * du + v0 * dv) / q
+                Dim hu = u0 + sm * du, hv = v0 + sm * dv
+                Dim h2 = hu * hu + hv * hv
+                If h2 > (r + tol) * (r + tol) Then Return
+                Dim half = Math.Sqrt(Math.Max(0, r * r - h2) / q)
+                If half * Math.Sqrt(q) <= tol Then
+                    cands.Add(sm)
+                Else
+                    cands.Add(sm - half) : cands.Add(sm + half)
+                End If
+            ElseIf h0 <> h1 Then
+                cands.Add(h0 / (h0 - h1))
+            End If
+            For Each s In cands
+                Dim p = a.PointAt(Math.Max(0, Math.Min(1, s)))
+                Dim u, v As Double
+                pl.ClosestParameter(p, u, v)
+                Dim th = Math.Atan2(v, u)
+                If th < 0 Then th += 2 * Math.PI
+                ' Past the end: measure from the start going backwards instead, if that is nearer.
+                If th > arc.Angle AndAlso (2 * Math.PI - th) * r <= tol Then th -= 2 * Math.PI
+                Dim t = Math.Max(0, Math.Min(arc.Angle, th))
+                If (th - t) * r > tol OrElse (t - th) * r > tol Then Continue For
+                Dim pb = arc.PointAt(t)
+                Dim sa = s * a.Length
+                If sa < -tol OrElse sa > a.Length + tol OrElse p.DistanceTo(pb) > tol Then Continue For
+                events.Add(New IntersectionEvent With {.ParameterA = Math.Max(0, Math.Min(a.Length, sa)), .ParameterB = mapB(t), .PointA = p, .PointB = pb})
+            Next
+        End Sub
+    End Class
+
+    ''' <summary>The events of a curve-curve intersection; Count is 0 on a miss.</summary>
+    Public Class CurveIntersections
+        Implements IEnumerable(Of IntersectionEvent)
+
+        Private ReadOnly m_events As List(Of IntersectionEvent)
+
+        Friend Sub New(events As List(Of IntersectionEvent))
+            m_events = events
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return m_events.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(index As Integer) As IntersectionEvent
+            Get
+                Return m_events(index)
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator(Of IntersectionEvent) Implements IEnumerable(Of IntersectionEvent).GetEnumerator
+            Return m_events.GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return m_events.GetEnumerator()
+        End Function
+    End Class
+
+    ''' <summary>One crossing: parameters and points on curve A and curve B.</summary>
+    Public Class IntersectionEvent
+        Public Property ParameterA As Double
+        Public Property ParameterB As Double
+        Public Property PointA As Point3d
+        Public Property PointB As Point3d
+    End Class
+End Namespace
