@@ -5,7 +5,6 @@ Namespace Rhino
         Public Const ZeroTolerance As Double = 1.0E-12
         Public Const UnsetValue As Double = -1.23432101234321E+308
 
-        ''' <summary>True for a finite number that is not UnsetValue.</summary>
         Public Shared Function IsValidDouble(x As Double) As Boolean
             Return x <> UnsetValue AndAlso Not Double.IsNaN(x) AndAlso Not Double.IsInfinity(x)
         End Function

@@ -1,12 +1,10 @@
 ' Stand-in for the host kernel's Rhino.Geometry.Arc and ArcCurve, written from their callers.
 Namespace Rhino.Geometry
-    ''' <summary>A circular arc: centre at Plane.Origin, starting on Plane.XAxis and sweeping Angle
-    ''' radians counter-clockwise about Plane.ZAxis.</summary>
+    ''' <summary>Centre at Plane.Origin, from Plane.XAxis sweeping Angle radians about Plane.ZAxis.</summary>
     Public Structure Arc
         Public Plane As Rhino.Geometry.Plane, Radius As Double, Angle As Double
 
-        ''' <summary>The arc of the circle through the three points that runs from startPoint through
-        ''' interiorPoint to endPoint. Invalid when the points are collinear.</summary>
+        ''' <summary>From startPoint through interiorPoint to endPoint; invalid when collinear.</summary>
         Public Sub New(startPoint As Point3d, interiorPoint As Point3d, endPoint As Point3d)
             Dim u = interiorPoint - startPoint, v = endPoint - startPoint
             Dim n = Vector3d.CrossProduct(u, v)
@@ -39,7 +37,6 @@ Namespace Rhino.Geometry
             End Get
         End Property
 
-        ''' <summary>Point at angle t (radians from the start).</summary>
         Public Function PointAt(t As Double) As Point3d
             Return Plane.PointAt(Radius * Math.Cos(t), Radius * Math.Sin(t))
         End Function
@@ -63,7 +60,6 @@ Namespace Rhino.Geometry
         End Property
     End Structure
 
-    ''' <summary>An arc as a curve; Domain is [0, Angle].</summary>
     Public Class ArcCurve
         Inherits Curve
 
@@ -83,7 +79,7 @@ Namespace Rhino.Geometry
             Return Arc.PointAt(t)
         End Function
 
-        ''' <summary>Moves the start, middle and end points and rebuilds the arc through them.</summary>
+        ''' <summary>Rebuilds the arc through the moved start, middle and end.</summary>
         Public Overrides Function Transform(xform As Rhino.Geometry.Transform) As Boolean
             Dim a = Arc
             Dim full = a.Angle >= 2 * Math.PI - RhinoMath.SqrtEpsilon
@@ -95,7 +91,6 @@ Namespace Rhino.Geometry
             Return True
         End Function
 
-        ''' <summary>Exact box: ends plus the extreme points of the circle that lie on the sweep.</summary>
         Public Overrides Function GetBoundingBox(accurate As Boolean) As BoundingBox
             Dim a = Arc
             Dim bb As New BoundingBox({a.StartPoint, a.EndPoint})

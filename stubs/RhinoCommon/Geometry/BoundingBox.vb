@@ -1,6 +1,5 @@
 ' Stand-in for the host kernel's Rhino.Geometry.BoundingBox, written from its callers.
 Namespace Rhino.Geometry
-    ''' <summary>World-aligned box. Empty is invalid and neutral for Union.</summary>
     Public Structure BoundingBox
         Public Min As Point3d, Max As Point3d
 
@@ -16,11 +15,7 @@ Namespace Rhino.Geometry
             Next
         End Sub
 
-        Public Shared ReadOnly Property Empty As BoundingBox
-            Get
-                Return New BoundingBox(New Point3d(1, 0, 0), New Point3d(-1, 0, 0))
-            End Get
-        End Property
+        Public Shared ReadOnly Empty As New BoundingBox(New Point3d(1, 0, 0), New Point3d(-1, 0, 0))
 
         Public ReadOnly Property IsValid As Boolean
             Get
@@ -64,7 +59,6 @@ Namespace Rhino.Geometry
             Return c
         End Function
 
-        ''' <summary>The corner furthest from pt.</summary>
         Public Function FurthestPoint(pt As Point3d) As Point3d
             Return New Point3d(If(pt.X - Min.X > Max.X - pt.X, Min.X, Max.X),
                                If(pt.Y - Min.Y > Max.Y - pt.Y, Min.Y, Max.Y),

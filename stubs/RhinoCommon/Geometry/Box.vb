@@ -1,6 +1,6 @@
 ' Stand-in for the host kernel's Rhino.Geometry.Box, written from its callers.
 Namespace Rhino.Geometry
-    ''' <summary>Intervals X, Y, Z along a plane's axes. A default Box (zero plane) is invalid.</summary>
+    ''' <summary>A default Box is invalid.</summary>
     Public Structure Box
         Public Plane As Rhino.Geometry.Plane, X As Interval, Y As Interval, Z As Interval
 
@@ -34,7 +34,6 @@ Namespace Rhino.Geometry
             Inflate(amount, amount, amount)
         End Sub
 
-        ''' <summary>Grows each interval by the amount at both ends.</summary>
         Public Sub Inflate(xAmount As Double, yAmount As Double, zAmount As Double)
             X = Grow(X, xAmount) : Y = Grow(Y, yAmount) : Z = Grow(Z, zAmount)
         End Sub
@@ -43,12 +42,11 @@ Namespace Rhino.Geometry
             Return If(i.T0 <= i.T1, New Interval(i.T0 - a, i.T1 + a), New Interval(i.T0 + a, i.T1 - a))
         End Function
 
-        ''' <summary>Point at normalised parameters (0..1 along each interval).</summary>
+        ''' <summary>Normalised parameters, 0..1 along each interval.</summary>
         Public Function PointAt(x As Double, y As Double, z As Double) As Point3d
             Return Plane.PointAt(Me.X.ParameterAt(x), Me.Y.ParameterAt(y), Me.Z.ParameterAt(z))
         End Function
 
-        ''' <summary>Bottom four counter-clockwise in the plane, then the top four.</summary>
         Public Function GetCorners() As Point3d()
             Return {PointAt(0, 0, 0), PointAt(1, 0, 0), PointAt(1, 1, 0), PointAt(0, 1, 0),
                     PointAt(0, 0, 1), PointAt(1, 0, 1), PointAt(1, 1, 1), PointAt(0, 1, 1)}

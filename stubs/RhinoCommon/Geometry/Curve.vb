@@ -1,6 +1,5 @@
 ' Stand-in for the host kernel's Rhino.Geometry.Curve, LineCurve and PolylineCurve, written from their callers.
 Namespace Rhino.Geometry
-    ''' <summary>A curve whose parameter runs over Domain.</summary>
     Public MustInherit Class Curve
         Public MustOverride ReadOnly Property Domain As Interval
         Public MustOverride Function PointAt(t As Double) As Point3d
@@ -21,7 +20,6 @@ Namespace Rhino.Geometry
             End Get
         End Property
 
-        ''' <summary>Start and end coincide on a curve that is not a single segment.</summary>
         Public Overridable ReadOnly Property IsClosed As Boolean
             Get
                 Return PointAtStart.DistanceTo(PointAtEnd) <= RhinoMath.ZeroTolerance
@@ -53,12 +51,6 @@ Namespace Rhino.Geometry
             Dim l = Line.Length
             Return Line.PointAt(If(l = 0, 0.0, t / l))
         End Function
-
-        Public Overrides ReadOnly Property IsClosed As Boolean
-            Get
-                Return False
-            End Get
-        End Property
 
         Public Overrides Function Transform(xform As Rhino.Geometry.Transform) As Boolean
             Dim ln = Line

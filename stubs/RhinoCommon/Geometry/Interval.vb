@@ -17,7 +17,6 @@ Namespace Rhino.Geometry
                 Return Math.Max(T0, T1)
             End Get
         End Property
-        ''' <summary>T1 - T0, negative for a decreasing interval.</summary>
         Public ReadOnly Property Length As Double
             Get
                 Return T1 - T0
@@ -44,7 +43,6 @@ Namespace Rhino.Geometry
             End Get
         End Property
 
-        ''' <summary>Value at normalised parameter t (0 gives T0, 1 gives T1).</summary>
         Public Function ParameterAt(t As Double) As Double
             Return If(t = 1, T1, (1 - t) * T0 + t * T1)
         End Function
@@ -53,7 +51,7 @@ Namespace Rhino.Geometry
             Return New Interval(ParameterAt(normalized.T0), ParameterAt(normalized.T1))
         End Function
 
-        ''' <summary>Inverse of ParameterAt; UnsetValue for a singleton.</summary>
+        ''' <summary>UnsetValue for a singleton.</summary>
         Public Function NormalizedParameterAt(value As Double) As Double
             Return If(T1 = T0, RhinoMath.UnsetValue, (value - T0) / (T1 - T0))
         End Function
@@ -67,10 +65,6 @@ Namespace Rhino.Geometry
 
         Public Function IncludesParameter(t As Double) As Boolean
             Return Min <= t AndAlso t <= Max
-        End Function
-
-        Public Overrides Function ToString() As String
-            Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0},{1}", T0, T1)
         End Function
     End Structure
 End Namespace

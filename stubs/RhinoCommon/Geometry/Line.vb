@@ -11,62 +11,39 @@ Namespace Rhino.Geometry
             Me.From = [from] : Me.To = [from] + span
         End Sub
 
-        Public Shared ReadOnly Property Unset As Line
-            Get
-                Return New Line(Point3d.Unset, Point3d.Unset)
-            End Get
-        End Property
+        Public Shared ReadOnly Unset As New Line(Point3d.Unset, Point3d.Unset)
 
-        Public Property FromX As Double
+        Public ReadOnly Property FromX As Double
             Get
                 Return From.X
             End Get
-            Set(value As Double)
-                From.X = value
-            End Set
         End Property
-        Public Property FromY As Double
+        Public ReadOnly Property FromY As Double
             Get
                 Return From.Y
             End Get
-            Set(value As Double)
-                From.Y = value
-            End Set
         End Property
-        Public Property FromZ As Double
+        Public ReadOnly Property FromZ As Double
             Get
                 Return From.Z
             End Get
-            Set(value As Double)
-                From.Z = value
-            End Set
         End Property
-        Public Property ToX As Double
+        Public ReadOnly Property ToX As Double
             Get
                 Return [To].X
             End Get
-            Set(value As Double)
-                [To].X = value
-            End Set
         End Property
-        Public Property ToY As Double
+        Public ReadOnly Property ToY As Double
             Get
                 Return [To].Y
             End Get
-            Set(value As Double)
-                [To].Y = value
-            End Set
         End Property
-        Public Property ToZ As Double
+        Public ReadOnly Property ToZ As Double
             Get
                 Return [To].Z
             End Get
-            Set(value As Double)
-                [To].Z = value
-            End Set
         End Property
 
-        ''' <summary>Both ends valid and apart.</summary>
         Public ReadOnly Property IsValid As Boolean
             Get
                 Return From.IsValid AndAlso [To].IsValid AndAlso From <> [To]
@@ -93,7 +70,6 @@ Namespace Rhino.Geometry
             End Get
         End Property
 
-        ''' <summary>From at 0, To at 1.</summary>
         Public Function PointAt(t As Double) As Point3d
             Return If(t = 1, [To], From + t * Direction)
         End Function

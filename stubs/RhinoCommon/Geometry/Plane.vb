@@ -6,11 +6,10 @@ Namespace Rhino.Geometry
         Failure
     End Enum
 
-    ''' <summary>An origin and a right-handed orthonormal frame; Normal is ZAxis.</summary>
     Public Structure Plane
         Public Origin As Point3d, XAxis As Vector3d, YAxis As Vector3d, ZAxis As Vector3d
 
-        ''' <summary>Plane through origin with the given normal; X is chosen perpendicular to it.</summary>
+        ''' <summary>X is chosen perpendicular to the normal.</summary>
         Public Sub New(origin As Point3d, normal As Vector3d)
             Dim z = normal
             z.Unitize()
@@ -35,19 +34,9 @@ Namespace Rhino.Geometry
             End Get
         End Property
 
-        Public Shared ReadOnly Property WorldXY As Plane
-            Get
-                Return New Plane(Point3d.Origin, Vector3d.XAxis, Vector3d.YAxis)
-            End Get
-        End Property
+        Public Shared ReadOnly WorldXY As New Plane(Point3d.Origin, Vector3d.XAxis, Vector3d.YAxis)
+        Public Shared ReadOnly Unset As New Plane With {.Origin = Point3d.Unset, .XAxis = Vector3d.Unset, .YAxis = Vector3d.Unset, .ZAxis = Vector3d.Unset}
 
-        Public Shared ReadOnly Property Unset As Plane
-            Get
-                Return New Plane With {.Origin = Point3d.Unset, .XAxis = Vector3d.Unset, .YAxis = Vector3d.Unset, .ZAxis = Vector3d.Unset}
-            End Get
-        End Property
-
-        ''' <summary>Valid origin and a right-handed orthonormal frame.</summary>
         Public ReadOnly Property IsValid As Boolean
             Get
                 Const tol = RhinoMath.SqrtEpsilon
@@ -66,7 +55,6 @@ Namespace Rhino.Geometry
             Return Origin + u * XAxis + v * YAxis + w * ZAxis
         End Function
 
-        ''' <summary>(u, v) of pt's projection in the plane's frame.</summary>
         Public Function ClosestParameter(pt As Point3d, ByRef u As Double, ByRef v As Double) As Boolean
             Dim d = pt - Origin
             u = d * XAxis
@@ -85,7 +73,7 @@ Namespace Rhino.Geometry
             Return (pt - Origin) * ZAxis
         End Function
 
-        ''' <summary>Moves the frame by xform, keeping it orthonormal (X first, then Y).</summary>
+        ''' <summary>Keeps the frame orthonormal (X first, then Y).</summary>
         Public Function Transform(xform As Rhino.Geometry.Transform) As Boolean
             Dim o = xform * Origin
             Dim p = New Plane(o, xform * (Origin + XAxis) - o, xform * (Origin + YAxis) - o)
@@ -94,8 +82,7 @@ Namespace Rhino.Geometry
             Return True
         End Function
 
-        ''' <summary>Least-squares plane through points: origin at the centroid, normal along the
-        ''' least spread, X along the most. Failure for fewer than 3 points or collinear ones.</summary>
+        ''' <summary>Least squares: origin at the centroid, X along the most spread, normal along the least.</summary>
         Public Shared Function FitPlaneToPoints(points As IEnumerable(Of Point3d), ByRef plane As Plane) As PlaneFitResult
             Dim pts = If(points Is Nothing, New List(Of Point3d)(), points.Where(Function(p) p.IsValid).ToList())
             If pts.Count < 3 Then Return PlaneFitResult.Failure
@@ -109,7 +96,7 @@ Namespace Rhino.Geometry
                     Next
                 Next
             Next
-            ' Jacobi eigen-decomposition of the symmetric covariance; columns of e are eigenvectors.
+            ' Jacobi rotations; columns of e are the eigenvectors.
             Dim e(2, 2) As Double
             e(0, 0) = 1 : e(1, 1) = 1 : e(2, 2) = 1
             For sweep = 1 To 50
@@ -119,16 +106,13 @@ Namespace Rhino.Geometry
                         Dim th = 0.5 * Math.Atan2(2 * a(p, q), a(q, q) - a(p, p))
                         Dim cs = Math.Cos(th), sn = Math.Sin(th)
                         For k = 0 To 2
-                            Dim akp = a(k, p), akq = a(k, q)
+                            Dim akp = a(k, p), akq = a(k, q), ekp = e(k, p), ekq = e(k, q)
                             a(k, p) = cs * akp - sn * akq : a(k, q) = sn * akp + cs * akq
+                            e(k, p) = cs * ekp - sn * ekq : e(k, q) = sn * ekp + cs * ekq
                         Next
                         For k = 0 To 2
                             Dim apk = a(p, k), aqk = a(q, k)
                             a(p, k) = cs * apk - sn * aqk : a(q, k) = sn * apk + cs * aqk
-                        Next
-                        For k = 0 To 2
-                            Dim ekp = e(k, p), ekq = e(k, q)
-                            e(k, p) = cs * ekp - sn * ekq : e(k, q) = sn * ekp + cs * ekq
                         Next
                     Next
                 Next
@@ -138,7 +122,7 @@ Namespace Rhino.Geometry
             If l0 <= 0 OrElse l1 <= RhinoMath.SqrtEpsilon * l0 Then Return PlaneFitResult.Failure
             Dim x As New Vector3d(e(0, idx(0)), e(1, idx(0)), e(2, idx(0)))
             Dim z = Vector3d.CrossProduct(x, New Vector3d(e(0, idx(1)), e(1, idx(1)), e(2, idx(1))))
-            ' Deterministic orientation: normal towards +Z (then +Y, +X), X towards +X (then +Y, +Z).
+            ' Normal towards +Z, X towards +X (ties go to the next axis).
             If z.Z < 0 OrElse (z.Z = 0 AndAlso (z.Y < 0 OrElse (z.Y = 0 AndAlso z.X < 0))) Then z = -z
             If x.X < 0 OrElse (x.X = 0 AndAlso (x.Y < 0 OrElse (x.Y = 0 AndAlso x.Z < 0))) Then x = -x
             plane = New Plane(c, x, Vector3d.CrossProduct(z, x))

@@ -7,17 +7,8 @@ Namespace Rhino.Geometry
             Me.X = x : Me.Y = y : Me.Z = z
         End Sub
 
-        Public Shared ReadOnly Property Origin As Point3d
-            Get
-                Return New Point3d(0, 0, 0)
-            End Get
-        End Property
-
-        Public Shared ReadOnly Property Unset As Point3d
-            Get
-                Return New Point3d(RhinoMath.UnsetValue, RhinoMath.UnsetValue, RhinoMath.UnsetValue)
-            End Get
-        End Property
+        Public Shared ReadOnly Origin As New Point3d(0, 0, 0)
+        Public Shared ReadOnly Unset As New Point3d(RhinoMath.UnsetValue, RhinoMath.UnsetValue, RhinoMath.UnsetValue)
 
         Public ReadOnly Property IsValid As Boolean
             Get

@@ -6,7 +6,6 @@ Namespace Rhino.Geometry
 
         Private ReadOnly m_segments As New List(Of Curve)()
 
-        ''' <summary>Appends a copy of the curve.</summary>
         Public Function Append(curve As Curve) As Boolean
             If curve Is Nothing Then Return False
             m_segments.Add(curve.DuplicateCurve())

@@ -18,14 +18,12 @@ Namespace Rhino.Geometry
             Add(New Point3d(x, y, z))
         End Sub
 
-        ''' <summary>At least 4 points with the last equal to the first.</summary>
         Public ReadOnly Property IsClosed As Boolean
             Get
                 Return Count >= 4 AndAlso Me(0).DistanceTo(Me(Count - 1)) <= RhinoMath.ZeroTolerance
             End Get
         End Property
 
-        ''' <summary>At least 2 valid points and a non-zero length.</summary>
         Public ReadOnly Property IsValid As Boolean
             Get
                 Return Count >= 2 AndAlso m_items.All(Function(p) p.IsValid) AndAlso Length > 0
@@ -52,8 +50,7 @@ Namespace Rhino.Geometry
             End Get
         End Property
 
-        ''' <summary>Removes points closer than tolerance to the previous kept point; the last point
-        ''' is kept (replacing the previous kept one when they are close). Returns the number removed.</summary>
+        ''' <summary>Drops points within tolerance of the previous kept one (the last point always stays).</summary>
         Public Function DeleteShortSegments(tolerance As Double) As Integer
             If Count < 2 Then Return 0
             Dim kept As New List(Of Point3d) From {Me(0)}

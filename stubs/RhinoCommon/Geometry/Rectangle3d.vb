@@ -1,6 +1,5 @@
 ' Stand-in for the host kernel's Rhino.Geometry.Rectangle3d, written from its callers.
 Namespace Rhino.Geometry
-    ''' <summary>Intervals X, Y along a plane's axes; Width and Height are signed.</summary>
     Public Structure Rectangle3d
         Public Plane As Rhino.Geometry.Plane, X As Interval, Y As Interval
 
@@ -12,14 +11,9 @@ Namespace Rhino.Geometry
             Me.Plane = plane : X = xSize : Y = ySize
         End Sub
 
-        Public Shared ReadOnly Property Unset As Rectangle3d
-            Get
-                Dim u As New Interval(RhinoMath.UnsetValue, RhinoMath.UnsetValue)
-                Return New Rectangle3d(Rhino.Geometry.Plane.Unset, u, u)
-            End Get
-        End Property
+        Public Shared ReadOnly Unset As New Rectangle3d(Rhino.Geometry.Plane.Unset, New Interval(RhinoMath.UnsetValue, RhinoMath.UnsetValue), New Interval(RhinoMath.UnsetValue, RhinoMath.UnsetValue))
 
-        ''' <summary>A valid plane and valid intervals; a zero or negative size is still valid.</summary>
+        ''' <summary>A zero or negative size is still valid.</summary>
         Public ReadOnly Property IsValid As Boolean
             Get
                 Return Plane.IsValid AndAlso X.IsValid AndAlso Y.IsValid
@@ -38,12 +32,11 @@ Namespace Rhino.Geometry
             End Get
         End Property
 
-        ''' <summary>Corners 0..3 in order around: (X.T0,Y.T0), (X.T1,Y.T0), (X.T1,Y.T1), (X.T0,Y.T1).</summary>
+        ''' <summary>0..3 around from (X.T0, Y.T0).</summary>
         Public Function Corner(index As Integer) As Point3d
             Return Plane.PointAt(If(index = 1 OrElse index = 2, X.T1, X.T0), If(index >= 2, Y.T1, Y.T0))
         End Function
 
-        ''' <summary>Closed, 5 points.</summary>
         Public Function ToPolyline() As Polyline
             Return New Polyline({Corner(0), Corner(1), Corner(2), Corner(3), Corner(0)})
         End Function

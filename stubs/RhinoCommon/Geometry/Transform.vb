@@ -1,8 +1,8 @@
 ' Stand-in for the host kernel's Rhino.Geometry.Transform, written from its callers.
 Namespace Rhino.Geometry
-    ''' <summary>A 4x4 row-major matrix acting on column vectors. A default Transform is all zero.</summary>
+    ''' <summary>4x4 row-major, on column vectors; a default Transform is all zero.</summary>
     Public Structure Transform
-        ' 16 entries, copied before every write so that copies of the structure never share them.
+        ' Copied before every write, so copies never share it.
         Private m As Double()
 
         Default Public Property Item(row As Integer, column As Integer) As Double
@@ -25,23 +25,9 @@ Namespace Rhino.Geometry
             Return t
         End Function
 
-        Public Shared ReadOnly Property Identity As Transform
-            Get
-                Return Diagonal(1)
-            End Get
-        End Property
-
-        Public Shared ReadOnly Property ZeroTransformation As Transform
-            Get
-                Return Diagonal(0)
-            End Get
-        End Property
-
-        Public Shared ReadOnly Property Unset As Transform
-            Get
-                Return New Transform With {.m = Enumerable.Repeat(RhinoMath.UnsetValue, 16).ToArray()}
-            End Get
-        End Property
+        Public Shared ReadOnly Identity As Transform = Diagonal(1)
+        Public Shared ReadOnly ZeroTransformation As Transform = Diagonal(0)
+        Public Shared ReadOnly Unset As New Transform With {.m = Enumerable.Repeat(RhinoMath.UnsetValue, 16).ToArray()}
 
         Public ReadOnly Property IsValid As Boolean
             Get
@@ -55,7 +41,6 @@ Namespace Rhino.Geometry
             Return t
         End Function
 
-        ''' <summary>Projects points along the plane's normal onto it.</summary>
         Public Shared Function PlanarProjection(plane As Plane) As Transform
             Dim n = plane.ZAxis
             n.Unitize()
@@ -71,8 +56,7 @@ Namespace Rhino.Geometry
             Return t
         End Function
 
-        ''' <summary>Maps the point with coordinates (u, v, w) in plane1's frame to the point with the same
-        ''' coordinates in plane0's frame: ChangeBasis(WorldXY, pl) takes pl.PointAt(u, v) to (u, v, 0).</summary>
+        ''' <summary>Coordinates in plane1's frame to the same coordinates in plane0's frame.</summary>
         Public Shared Function ChangeBasis(plane0 As Plane, plane1 As Plane) As Transform
             Dim inv As Transform = Nothing
             If Not Frame(plane1).TryGetInverse(inv) Then Return Unset
@@ -118,7 +102,7 @@ Namespace Rhino.Geometry
                     Next
                 Next
             Next
-            Dim t = ZeroTransformation
+            Dim t = Diagonal(0)
             For i = 0 To 3
                 For j = 0 To 3
                     t.m(i * 4 + j) = a(i, j + 4)
@@ -129,7 +113,7 @@ Namespace Rhino.Geometry
         End Function
 
         Public Shared Operator *(a As Transform, b As Transform) As Transform
-            Dim t = ZeroTransformation
+            Dim t = Diagonal(0)
             For i = 0 To 3
                 For j = 0 To 3
                     Dim s = 0.0
@@ -150,7 +134,6 @@ Namespace Rhino.Geometry
                                (t(2, 0) * p.X + t(2, 1) * p.Y + t(2, 2) * p.Z + t(2, 3)) / w)
         End Operator
 
-        ''' <summary>Applies the 3x3 part; translation does not move a vector.</summary>
         Public Shared Operator *(t As Transform, v As Vector3d) As Vector3d
             Return New Vector3d(t(0, 0) * v.X + t(0, 1) * v.Y + t(0, 2) * v.Z,
                                 t(1, 0) * v.X + t(1, 1) * v.Y + t(1, 2) * v.Z,

@@ -7,31 +7,11 @@ Namespace Rhino.Geometry
             Me.X = x : Me.Y = y : Me.Z = z
         End Sub
 
-        Public Shared ReadOnly Property XAxis As Vector3d
-            Get
-                Return New Vector3d(1, 0, 0)
-            End Get
-        End Property
-        Public Shared ReadOnly Property YAxis As Vector3d
-            Get
-                Return New Vector3d(0, 1, 0)
-            End Get
-        End Property
-        Public Shared ReadOnly Property ZAxis As Vector3d
-            Get
-                Return New Vector3d(0, 0, 1)
-            End Get
-        End Property
-        Public Shared ReadOnly Property Zero As Vector3d
-            Get
-                Return New Vector3d(0, 0, 0)
-            End Get
-        End Property
-        Public Shared ReadOnly Property Unset As Vector3d
-            Get
-                Return New Vector3d(RhinoMath.UnsetValue, RhinoMath.UnsetValue, RhinoMath.UnsetValue)
-            End Get
-        End Property
+        Public Shared ReadOnly XAxis As New Vector3d(1, 0, 0)
+        Public Shared ReadOnly YAxis As New Vector3d(0, 1, 0)
+        Public Shared ReadOnly ZAxis As New Vector3d(0, 0, 1)
+        Public Shared ReadOnly Zero As New Vector3d(0, 0, 0)
+        Public Shared ReadOnly Unset As New Vector3d(RhinoMath.UnsetValue, RhinoMath.UnsetValue, RhinoMath.UnsetValue)
 
         Public ReadOnly Property IsValid As Boolean
             Get
@@ -57,7 +37,6 @@ Namespace Rhino.Geometry
             End Get
         End Property
 
-        ''' <summary>Scales to unit length; False (and unchanged) when zero or invalid.</summary>
         Public Function Unitize() As Boolean
             Dim l = Length
             If Not IsValid OrElse l <= RhinoMath.ZeroTolerance Then Return False
@@ -65,7 +44,7 @@ Namespace Rhino.Geometry
             Return True
         End Function
 
-        ''' <summary>Rotates by angle (radians, right hand) about axis through the origin.</summary>
+        ''' <summary>Right-hand rotation, angle in radians.</summary>
         Public Function Rotate(angle As Double, axis As Vector3d) As Boolean
             If Not axis.Unitize() Then Return False
             Dim c = Math.Cos(angle), s = Math.Sin(angle)
@@ -83,10 +62,6 @@ Namespace Rhino.Geometry
 
         Public Shared Function CrossProduct(a As Vector3d, b As Vector3d) As Vector3d
             Return New Vector3d(a.Y * b.Z - a.Z * b.Y, a.Z * b.X - a.X * b.Z, a.X * b.Y - a.Y * b.X)
-        End Function
-
-        Public Overrides Function ToString() As String
-            Return String.Format(Globalization.CultureInfo.InvariantCulture, "{0},{1},{2}", X, Y, Z)
         End Function
 
         Public Shared Operator -(a As Vector3d) As Vector3d

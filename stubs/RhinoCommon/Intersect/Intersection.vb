@@ -6,8 +6,7 @@ Namespace Rhino.Geometry.Intersect
         Private Sub New()
         End Sub
 
-        ''' <summary>t is the line parameter (0 at From, 1 at To) where the infinite line crosses the
-        ''' plane. False when they are parallel.</summary>
+        ''' <summary>t: line parameter (0 at From, 1 at To) of the crossing. False when parallel.</summary>
         Public Shared Function LinePlane(line As Line, plane As Plane, ByRef t As Double) As Boolean
             Dim d = line.Direction
             Dim n = plane.ZAxis
@@ -17,8 +16,7 @@ Namespace Rhino.Geometry.Intersect
             Return True
         End Function
 
-        ''' <summary>The common line, a unit segment starting at the point nearest planeA's origin.
-        ''' False when the planes are parallel.</summary>
+        ''' <summary>A unit segment from the point nearest planeA's origin. False when parallel.</summary>
         Public Shared Function PlanePlane(planeA As Plane, planeB As Plane, ByRef intersectionLine As Line) As Boolean
             Dim na = planeA.ZAxis, nb = planeB.ZAxis
             Dim u = Vector3d.CrossProduct(na, nb)
@@ -29,8 +27,7 @@ Namespace Rhino.Geometry.Intersect
             Return True
         End Function
 
-        ''' <summary>Crossings of a line curve (curveA) with a line, polyline, arc or poly curve made of
-        ''' those (curveB), sorted by ParameterA. A collinear overlap gives events at its two ends.</summary>
+        ''' <summary>curveA a LineCurve; curveB lines and arcs. Sorted by ParameterA; an overlap gives its two ends.</summary>
         Public Shared Function CurveCurve(curveA As Curve, curveB As Curve, tolerance As Double, overlapTolerance As Double) As CurveIntersections
             Dim events As New List(Of IntersectionEvent)()
             Dim la = TryCast(curveA, LineCurve)
@@ -38,7 +35,7 @@ Namespace Rhino.Geometry.Intersect
                 tolerance = Math.Max(tolerance, RhinoMath.ZeroTolerance)
                 Pieces(curveB, Function(t) t, la.Line, tolerance, events)
                 events.Sort(Function(x, y) x.ParameterA.CompareTo(y.ParameterA))
-                ' Hits at a shared vertex (or at the seam of a closed curve) are found twice.
+                ' A hit at a shared vertex is found twice.
                 For i = events.Count - 1 To 1 Step -1
                     If events(i).ParameterA - events(i - 1).ParameterA <= tolerance AndAlso
                        events(i).PointB.DistanceTo(events(i - 1).PointB) <= tolerance Then events.RemoveAt(i)
@@ -47,7 +44,7 @@ Namespace Rhino.Geometry.Intersect
             Return New CurveIntersections(events)
         End Function
 
-        ' Splits c into line and arc pieces; map turns a piece's own parameter into c's parameter.
+        ' map: a piece's own parameter to c's.
         Private Shared Sub Pieces(c As Curve, map As Func(Of Double, Double), a As Line, tol As Double, events As List(Of IntersectionEvent))
             If TypeOf c Is LineCurve Then
                 Dim b = DirectCast(c, LineCurve).Line, l = b.Length
@@ -69,8 +66,6 @@ Namespace Rhino.Geometry.Intersect
             End If
         End Sub
 
-        ' Adds an event for line parameters s on a and t on b, each 0..1, if both lie on the segments
-        ' (within tol) and the points are within tol.
         Private Shared Sub AddHit(a As Line, s As Double, b As Line, t As Double, tol As Double, mapB As Func(Of Double, Double), events As List(Of IntersectionEvent))
             Dim la = a.Length, lb = b.Length
             If s * la < -tol OrElse (s - 1) * la > tol OrElse t * lb < -tol OrElse (t - 1) * lb > tol Then Return
@@ -89,7 +84,7 @@ Namespace Rhino.Geometry.Intersect
                 AddHit(a, (de * (e * w) - ee * (d * w)) / den, b, (dd * (e * w) - de * (d * w)) / den, tol, mapB, events)
                 Return
             End If
-            ' Parallel: if collinear within tol, report both ends of the overlap.
+            ' Parallel: the ends of a collinear overlap.
             Dim s0 = a.ClosestParameter(b.From), s1 = a.ClosestParameter(b.To)
             If a.PointAt(s0).DistanceTo(b.From) > tol Then Return
             Dim lo = Math.Max(0, Math.Min(s0, s1)), hi = Math.Min(1, Math.Max(s0, s1))
@@ -100,49 +95,33 @@ Namespace Rhino.Geometry.Intersect
 
         Private Shared Sub LineArc(a As Line, arc As Arc, tol As Double, mapB As Func(Of Double, Double), events As List(Of IntersectionEvent))
             If Not arc.IsValid Then Return
-            Dim pl = arc.Plane, r = arc.Radius
-            Dim d = a.Direction
-            Dim h0 = pl.DistanceTo(a.From), h1 = pl.DistanceTo(a.To)
-            Dim cands As New List(Of Double)()
-            If Math.Abs(h0) <= tol AndAlso Math.Abs(h1) <= tol Then
-                ' In the arc's plane: circle against the line in plane coordinates.
-                Dim u0, v0, u1, v1 As Double
-                pl.ClosestParameter(a.From, u0, v0)
-                pl.ClosestParameter(a.To, u1, v1)
-                Dim du = u1 - u0, dv = v1 - v0, q = du * du + dv * dv
+            Dim pl = arc.Plane, r = arc.Radius, h0 = pl.DistanceTo(a.From), h1 = pl.DistanceTo(a.To)
+            Dim ss As New List(Of Double)()
+            If Math.Abs(h0) > tol OrElse Math.Abs(h1) > tol Then
+                If h0 <> h1 Then ss.Add(h0 / (h0 - h1))
+            Else
+                ' In the arc's plane: |w + s d| = r.
+                Dim w = pl.ClosestPoint(a.From) - pl.Origin, d = pl.ClosestPoint(a.To) - pl.Origin - w
+                Dim q = d * d
                 If q = 0 Then Return
-                Dim sm = -(u0 * du + v0 * dv) / q
-                Dim hu = u0 + sm * du, hv = v0 + sm * dv
-                Dim h2 = hu * hu + hv * hv
+                Dim sm = -(w * d) / q, h2 = (w + sm * d).SquareLength
                 If h2 > (r + tol) * (r + tol) Then Return
                 Dim half = Math.Sqrt(Math.Max(0, r * r - h2) / q)
-                If half * Math.Sqrt(q) <= tol Then
-                    cands.Add(sm)
-                Else
-                    cands.Add(sm - half) : cands.Add(sm + half)
-                End If
-            ElseIf h0 <> h1 Then
-                cands.Add(h0 / (h0 - h1))
+                ss.AddRange(If(half * Math.Sqrt(q) <= tol, {sm}, {sm - half, sm + half}))
             End If
-            For Each s In cands
-                Dim p = a.PointAt(Math.Max(0, Math.Min(1, s)))
-                Dim u, v As Double
-                pl.ClosestParameter(p, u, v)
-                Dim th = Math.Atan2(v, u)
+            For Each s In ss
+                Dim p = a.PointAt(Math.Max(0, Math.Min(1, s))), x = p - pl.Origin
+                Dim th = Math.Atan2(x * pl.YAxis, x * pl.XAxis)
                 If th < 0 Then th += 2 * Math.PI
-                ' Past the end: measure from the start going backwards instead, if that is nearer.
-                If th > arc.Angle AndAlso (2 * Math.PI - th) * r <= tol Then th -= 2 * Math.PI
-                Dim t = Math.Max(0, Math.Min(arc.Angle, th))
-                If (th - t) * r > tol OrElse (t - th) * r > tol Then Continue For
-                Dim pb = arc.PointAt(t)
-                Dim sa = s * a.Length
-                If sa < -tol OrElse sa > a.Length + tol OrElse p.DistanceTo(pb) > tol Then Continue For
+                If th > arc.Angle AndAlso (2 * Math.PI - th) * r <= tol Then th -= 2 * Math.PI ' just before the start
+                Dim t = Math.Max(0, Math.Min(arc.Angle, th)), pb = arc.PointAt(t), sa = s * a.Length
+                If Math.Abs(th - t) * r > tol OrElse sa < -tol OrElse sa > a.Length + tol OrElse p.DistanceTo(pb) > tol Then Continue For
                 events.Add(New IntersectionEvent With {.ParameterA = Math.Max(0, Math.Min(a.Length, sa)), .ParameterB = mapB(t), .PointA = p, .PointB = pb})
             Next
         End Sub
     End Class
 
-    ''' <summary>The events of a curve-curve intersection; Count is 0 on a miss.</summary>
+    ''' <summary>Count is 0 on a miss.</summary>
     Public Class CurveIntersections
         Implements IEnumerable(Of IntersectionEvent)
 
@@ -173,7 +152,6 @@ Namespace Rhino.Geometry.Intersect
         End Function
     End Class
 
-    ''' <summary>One crossing: parameters and points on curve A and curve B.</summary>
     Public Class IntersectionEvent
         Public Property ParameterA As Double
         Public Property ParameterB As Double
