@@ -568,7 +568,7 @@ Partial Public Class Component_Substrate
 				m_line = ln
 				m_mark = False
 
-				If m_line.Bx - m_line.Ax < 1.0E-32 Then
+				If m_line.Bx - m_line.Ax < 0.000000001 Then
 					m_a = Double.PositiveInfinity
 					m_b = Double.PositiveInfinity
 				Else
