@@ -99,6 +99,7 @@ Partial Public Class Component_Substrate
 					angle1 *= -1
 				End If
 				tangent1.Rotate(angle1, Rhino.Geometry.Vector3d.ZAxis)
+				tangent1 *= len2beat
 				' The branch is fitted in one direction only. FitRoad ignores hits with t0 below
 				' 1e-6, so the parent at the start point does not cut it to zero length.
 				Dim line1 As Rhino.Geometry.Line = road_grid.FitRoad(pt1, tangent1)

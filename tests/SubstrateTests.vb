@@ -34,11 +34,10 @@ Public Class SubstrateTests
         Dim edges As Line() = Enumerable.Range(0, 4).Select(Function(k) New Line(Border.Corner(k), Border.Corner((k + 1) Mod 4))).ToArray()
         For i As Integer = 0 To lines.Count - 1
             Dim ln As Line = lines(i)
-            Dim unitBranch As Boolean = i >= 3 AndAlso Math.Abs(ln.Length - 1) < Tol
             For Each p As Point3d In {ln.From, ln.To}
                 Dim q As Point3d = p, k As Integer = i
                 Assert.Equal(0.0, q.Z)
-                Assert.True(unitBranch OrElse edges.Any(Function(b) OnLine(q, b)) OrElse lines.Where(Function(o, n) n <> k AndAlso OnLine(q, o)).Any(), $"line {i} ends in the open")
+                Assert.True(edges.Any(Function(b) OnLine(q, b)) OrElse lines.Where(Function(o, n) n <> k AndAlso OnLine(q, o)).Any(), $"line {i} ends in the open")
             Next
             Dim dir As Vector3d = ln.UnitTangent
             If i < 3 Then

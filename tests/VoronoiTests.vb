@@ -4,6 +4,7 @@ Imports Grasshopper.Kernel
 Imports Grasshopper.Kernel.Geometry
 Imports Rhino.Geometry
 
+#Disable Warning BC40008
 Public Class VoronoiTests
 
     Private Shared ReadOnly XY As Plane = Plane.WorldXY

@@ -226,13 +226,13 @@ Namespace Grasshopper.Kernel.Geometry
     ''' A proximity query: after SolveProximity, IndexList holds up to group other nodes nearest to
     ''' node (index is its own position in the list), nearest first, with min ≤ distance ≤ max.
     ''' </summary>
-    Public Class Node2Proximity
-        Friend ReadOnly m_node As Node2
+    Public MustInherit Class NodeProximity(Of TNode)
+        Friend ReadOnly m_node As TNode
         Friend ReadOnly m_index, m_group As Integer
         Friend ReadOnly m_min, m_max As Double
         Private m_list As New List(Of Integer)
 
-        Public Sub New(node As Node2, index As Integer, group As Integer, min As Double, max As Double)
+        Protected Sub New(node As TNode, index As Integer, group As Integer, min As Double, max As Double)
             m_node = node : m_index = index : m_group = group : m_min = min : m_max = max
         End Sub
 
@@ -252,31 +252,20 @@ Namespace Grasshopper.Kernel.Geometry
         End Property
     End Class
 
-    ''' <summary>The 3D form of Node2Proximity.</summary>
+    Public Class Node2Proximity
+        Inherits NodeProximity(Of Node2)
+
+        Public Sub New(node As Node2, index As Integer, group As Integer, min As Double, max As Double)
+            MyBase.New(node, index, group, min, max)
+        End Sub
+    End Class
+
     Public Class Node3Proximity
-        Friend ReadOnly m_node As Node3
-        Friend ReadOnly m_index, m_group As Integer
-        Friend ReadOnly m_min, m_max As Double
-        Private m_list As New List(Of Integer)
+        Inherits NodeProximity(Of Node3)
 
         Public Sub New(node As Node3, index As Integer, group As Integer, min As Double, max As Double)
-            m_node = node : m_index = index : m_group = group : m_min = min : m_max = max
+            MyBase.New(node, index, group, min, max)
         End Sub
-
-        Public Property IndexList As List(Of Integer)
-            Get
-                Return m_list
-            End Get
-            Friend Set(value As List(Of Integer))
-                m_list = value
-            End Set
-        End Property
-
-        Public ReadOnly Property CurrentCount As Integer
-            Get
-                Return m_list.Count
-            End Get
-        End Property
     End Class
 
 End Namespace
