@@ -1,7 +1,3 @@
-Imports System
-Imports System.Collections.Generic
-Imports System.Linq
-
 Imports Grasshopper.Kernel.Geometry
 Imports Grasshopper.Kernel.Types
 Imports Rhino.Geometry
