@@ -21,7 +21,9 @@ Namespace Grasshopper.Kernel.Geometry.Voronoi
             vs = New List(Of Point3d)(b.Verts)
             faces.AddRange(b.Loops)
             onBox.AddRange(faces.Select(Function(f) True))
-            eps = 0.0000000001 * Math.Max(1, b.GetBoundingBox(True).Diagonal.Length)
+            ' Rounding grows with the distance from the origin as well as with the box's size.
+            Dim bb = b.GetBoundingBox(True)
+            eps = 0.0000000001 * Math.Max(1, bb.Diagonal.Length + 0.001 * Math.Max((bb.Min - Point3d.Origin).Length, (bb.Max - Point3d.Origin).Length))
         End Sub
 
         ''' <summary>Cuts by the bisector plane between the seed and each point, keeping the seed's side.</summary>

@@ -1,4 +1,4 @@
-' Stand-in for the host kernel's Grasshopper.Kernel.Geometry.ConvexHull.Solver, written from its callers.
+' Stand-in for the host's Grasshopper.Kernel.Geometry.ConvexHull.Solver, written from its callers.
 Namespace Grasshopper.Kernel.Geometry.ConvexHull
 
     Public NotInheritable Class Solver

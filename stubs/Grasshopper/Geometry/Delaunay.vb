@@ -1,4 +1,4 @@
-' Stand-in for the host kernel's Grasshopper.Kernel.Geometry.Delaunay (Solver, Face, Connectivity), written from its callers; the triangulation is NetTopologySuite's.
+' Stand-in for the host's Grasshopper.Kernel.Geometry.Delaunay (Solver, Face, Connectivity), written from its callers; the triangulation is NetTopologySuite's.
 Imports NetTopologySuite.Geometries
 Imports NetTopologySuite.Triangulate
 Imports NetTopologySuite.Triangulate.QuadEdge

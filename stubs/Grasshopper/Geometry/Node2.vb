@@ -1,4 +1,4 @@
-' Stand-in for the host kernel's Grasshopper.Kernel.Geometry.Node2 and Node2List, written from their callers.
+' Stand-in for the host's Grasshopper.Kernel.Geometry.Node2 and Node2List, written from their callers.
 Namespace Grasshopper.Kernel.Geometry
 
     Public Class Node2

@@ -1,4 +1,4 @@
-' Stand-in for the host kernel's Grasshopper.Kernel.Geometry.Node3 and Node3List, written from their callers.
+' Stand-in for the host's Grasshopper.Kernel.Geometry.Node3 and Node3List, written from their callers.
 Namespace Grasshopper.Kernel.Geometry
 
     Public Class Node3
@@ -23,15 +23,6 @@ Namespace Grasshopper.Kernel.Geometry
             Get
                 Return m_nodes.Count
             End Get
-        End Property
-
-        Default Public Property Item(index As Integer) As Node3
-            Get
-                Return m_nodes(index)
-            End Get
-            Set(value As Node3)
-                m_nodes(index) = value
-            End Set
         End Property
 
         Public ReadOnly Property Node(index As Integer) As Node3

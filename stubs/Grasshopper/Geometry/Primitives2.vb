@@ -1,4 +1,4 @@
-' Stand-in for the host kernel's 2D primitives (Line2, LineX, Side2, Vec2, Rectangle2, Region2), written from their callers.
+' Stand-in for the host's 2D primitives (Line2, LineX, Side2, Vec2, Rectangle2, Region2), written from their callers.
 Namespace Grasshopper.Kernel.Geometry
 
     ''' <summary>Where a point lies seen along a directed line: Left is counter-clockwise of it.</summary>

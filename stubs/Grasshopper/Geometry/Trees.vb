@@ -1,4 +1,4 @@
-' Stand-in for the host kernel's node trees, leaves and proximity searches (Node2Tree, Node3Tree, ...), written from their callers.
+' Stand-in for the host's node trees, leaves and proximity searches (Node2Tree, Node3Tree, ...), written from their callers.
 Namespace Grasshopper.Kernel.Geometry
 
     ''' <summary>The quad tree (2 dimensions) or oct tree (3) behind Node2Tree and Node3Tree.</summary>

@@ -1,4 +1,4 @@
-' Stand-in for the host kernel's Grasshopper.Kernel.Geometry.Voronoi (Solver, Cell2), written from its callers.
+' Stand-in for the host's Grasshopper.Kernel.Geometry.Voronoi (Solver, Cell2), written from its callers.
 Imports Rhino.Geometry
 
 Namespace Grasshopper.Kernel.Geometry.Voronoi

@@ -15,7 +15,6 @@ Namespace Grasshopper.Kernel
         Protected Sub New(name As String, nickname As String, description As String, category As String, subCategory As String)
             Me.Name = name
             Me.NickName = nickname
-            Me.Description = description
             Me.Category = category
             Me.SubCategory = subCategory
             Params = New GH_ComponentParamServer(Me)
@@ -25,7 +24,6 @@ Namespace Grasshopper.Kernel
 
         Public Property Name As String
         Public Property NickName As String
-        Public Property Description As String
         Public Property Category As String
         Public Property SubCategory As String
         ''' <summary>Short text shown under the component.</summary>
@@ -67,13 +65,6 @@ Namespace Grasshopper.Kernel
         Public Function RuntimeMessages(level As GH_RuntimeMessageLevel) As IList(Of String)
             Return m_messages.Where(Function(m) m.Key = level).Select(Function(m) m.Value).ToList()
         End Function
-
-        ''' <summary>The worst level among the current messages; Blank when there are none.</summary>
-        Public ReadOnly Property RuntimeMessageLevel As GH_RuntimeMessageLevel
-            Get
-                Return If(m_messages.Count = 0, GH_RuntimeMessageLevel.Blank, m_messages.Max(Function(m) m.Key))
-            End Get
-        End Property
 
         ''' <summary>
         ''' Clears the outputs and messages; with recompute, solves again: every non-optional input

@@ -17,9 +17,7 @@ Namespace Grasshopper.Kernel
         tree
     End Enum
 
-    ''' <summary>Ordered by severity, so the worst message level is the largest.</summary>
     Public Enum GH_RuntimeMessageLevel
-        Blank
         Warning
         [Error]
     End Enum

@@ -39,12 +39,7 @@ Namespace Grasshopper.Kernel
     ''' <summary>Names new variable parameters from a format and a first number, e.g. ("G{0}", 0).</summary>
     Public Class GH_IncrementalParamNameConstructor
         Public Sub New(format As String, start As Integer)
-            Me.Format = format
-            Me.Start = start
         End Sub
-
-        Public ReadOnly Property Format As String
-        Public ReadOnly Property Start As Integer
     End Class
 
 End Namespace

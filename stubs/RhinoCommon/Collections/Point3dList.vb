@@ -47,21 +47,9 @@ Namespace Rhino.Collections
             m_items.Add(item)
         End Sub
 
-        Public Sub Insert(index As Integer, item As Point3d)
-            m_items.Insert(index, item)
-        End Sub
-
-        Public Sub RemoveAt(index As Integer)
-            m_items.RemoveAt(index)
-        End Sub
-
         Public Sub Clear()
             m_items.Clear()
         End Sub
-
-        Public Function ToArray() As Point3d()
-            Return m_items.ToArray()
-        End Function
 
         Public ReadOnly Property BoundingBox As Rhino.Geometry.BoundingBox
             Get

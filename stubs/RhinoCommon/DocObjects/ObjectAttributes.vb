@@ -2,10 +2,7 @@
 Namespace Rhino.DocObjects
 
     Public Enum ObjectColorSource
-        ColorFromLayer = 0
         ColorFromObject = 1
-        ColorFromMaterial = 2
-        ColorFromParent = 3
     End Enum
 
     Public Class ObjectAttributes

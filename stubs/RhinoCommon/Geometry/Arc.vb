@@ -19,21 +19,9 @@ Namespace Rhino.Geometry
             If Angle <= 0 Then Angle += 2 * Math.PI
         End Sub
 
-        Public ReadOnly Property Center As Point3d
-            Get
-                Return Plane.Origin
-            End Get
-        End Property
-
         Public ReadOnly Property IsValid As Boolean
             Get
                 Return Plane.IsValid AndAlso Radius > RhinoMath.ZeroTolerance AndAlso Angle > 0 AndAlso Angle <= 2 * Math.PI
-            End Get
-        End Property
-
-        Public ReadOnly Property Length As Double
-            Get
-                Return Radius * Angle
             End Get
         End Property
 
@@ -44,12 +32,6 @@ Namespace Rhino.Geometry
         Public ReadOnly Property StartPoint As Point3d
             Get
                 Return PointAt(0)
-            End Get
-        End Property
-
-        Public ReadOnly Property MidPoint As Point3d
-            Get
-                Return PointAt(0.5 * Angle)
             End Get
         End Property
 
@@ -107,10 +89,6 @@ Namespace Rhino.Geometry
 
         Public Overrides Function DuplicateCurve() As Curve
             Return New ArcCurve(Arc)
-        End Function
-
-        Public Overrides Function GetLength() As Double
-            Return Arc.Length
         End Function
     End Class
 End Namespace

@@ -37,27 +37,11 @@ Namespace Rhino.Geometry
             If pt.IsValid Then Union(New BoundingBox(pt, pt))
         End Sub
 
-        Public ReadOnly Property Center As Point3d
-            Get
-                Return 0.5 * (Min + Max)
-            End Get
-        End Property
-
         Public ReadOnly Property Diagonal As Vector3d
             Get
                 Return Max - Min
             End Get
         End Property
-
-        ''' <summary>Bottom four counter-clockwise from Min, then the top four.</summary>
-        Public Function GetCorners() As Point3d()
-            Dim c(7) As Point3d
-            For i = 0 To 7
-                Dim xi = (i And 1) Xor ((i >> 1) And 1)
-                c(i) = New Point3d(If(xi = 1, Max.X, Min.X), If((i And 2) <> 0, Max.Y, Min.Y), If(i >= 4, Max.Z, Min.Z))
-            Next
-            Return c
-        End Function
 
         Public Function FurthestPoint(pt As Point3d) As Point3d
             Return New Point3d(If(pt.X - Min.X > Max.X - pt.X, Min.X, Max.X),

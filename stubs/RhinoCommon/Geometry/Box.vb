@@ -24,12 +24,6 @@ Namespace Rhino.Geometry
             End Get
         End Property
 
-        Public ReadOnly Property Center As Point3d
-            Get
-                Return PointAt(0.5, 0.5, 0.5)
-            End Get
-        End Property
-
         Public Sub Inflate(amount As Double)
             Inflate(amount, amount, amount)
         End Sub

@@ -1,5 +1,5 @@
 ' Stand-in for the host kernel's Rhino.Geometry.Brep: a polyhedron of planar polygon faces, written from its callers.
-' Cell3 in the Grasshopper stand-in builds its breps through the Friend constructor.
+' Cell3 in the host stand-in builds its breps through the Friend constructor.
 <Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("Grasshopper")>
 
 Namespace Rhino.Geometry
@@ -161,13 +161,6 @@ Namespace Rhino.Geometry
 
         Public Function DuplicateBrep() As Brep
             Return New Brep(Verts, Loops)
-        End Function
-
-        Public Function Transform(xform As Rhino.Geometry.Transform) As Boolean
-            For i = 0 To Verts.Count - 1
-                Verts(i) = xform * Verts(i)
-            Next
-            Return True
         End Function
     End Class
 

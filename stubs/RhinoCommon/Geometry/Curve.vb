@@ -6,7 +6,6 @@ Namespace Rhino.Geometry
         Public MustOverride Function Transform(xform As Rhino.Geometry.Transform) As Boolean
         Public MustOverride Function GetBoundingBox(accurate As Boolean) As BoundingBox
         Public MustOverride Function DuplicateCurve() As Curve
-        Public MustOverride Function GetLength() As Double
 
         Public ReadOnly Property PointAtStart As Point3d
             Get
@@ -66,10 +65,6 @@ Namespace Rhino.Geometry
         Public Overrides Function DuplicateCurve() As Curve
             Return New LineCurve(Line)
         End Function
-
-        Public Overrides Function GetLength() As Double
-            Return Line.Length
-        End Function
     End Class
 
     ''' <summary>A polyline; Domain is [0, segment count], segment i on [i, i+1].</summary>
@@ -124,10 +119,6 @@ Namespace Rhino.Geometry
 
         Public Overrides Function DuplicateCurve() As Curve
             Return New PolylineCurve(m_pl)
-        End Function
-
-        Public Overrides Function GetLength() As Double
-            Return m_pl.Length
         End Function
     End Class
 End Namespace

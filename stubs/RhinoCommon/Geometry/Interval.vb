@@ -7,24 +7,9 @@ Namespace Rhino.Geometry
             Me.T0 = t0 : Me.T1 = t1
         End Sub
 
-        Public ReadOnly Property Min As Double
-            Get
-                Return Math.Min(T0, T1)
-            End Get
-        End Property
-        Public ReadOnly Property Max As Double
-            Get
-                Return Math.Max(T0, T1)
-            End Get
-        End Property
         Public ReadOnly Property Length As Double
             Get
                 Return T1 - T0
-            End Get
-        End Property
-        Public ReadOnly Property Mid As Double
-            Get
-                Return 0.5 * (T0 + T1)
             End Get
         End Property
         Public ReadOnly Property IsValid As Boolean
@@ -61,10 +46,6 @@ Namespace Rhino.Geometry
                 Dim t = T0 : T0 = T1 : T1 = t
             End If
             Return IsIncreasing
-        End Function
-
-        Public Function IncludesParameter(t As Double) As Boolean
-            Return Min <= t AndAlso t <= Max
         End Function
     End Structure
 End Namespace

@@ -23,11 +23,6 @@ Namespace Rhino.Geometry
                 Return From.Y
             End Get
         End Property
-        Public ReadOnly Property FromZ As Double
-            Get
-                Return From.Z
-            End Get
-        End Property
         Public ReadOnly Property ToX As Double
             Get
                 Return [To].X
@@ -36,11 +31,6 @@ Namespace Rhino.Geometry
         Public ReadOnly Property ToY As Double
             Get
                 Return [To].Y
-            End Get
-        End Property
-        Public ReadOnly Property ToZ As Double
-            Get
-                Return [To].Z
             End Get
         End Property
 

@@ -13,19 +13,6 @@ Namespace Rhino.Geometry
             Normals = New MeshVertexNormalList(Me)
         End Sub
 
-        ''' <summary>Vertices exist and every face corner names one of them.</summary>
-        Public ReadOnly Property IsValid As Boolean
-            Get
-                If Vertices.Count = 0 OrElse Faces.Count = 0 Then Return False
-                For Each f In Faces.L
-                    For Each i In f.Corners
-                        If i < 0 OrElse i >= Vertices.Count Then Return False
-                    Next
-                Next
-                Return True
-            End Get
-        End Property
-
         ''' <summary>One flag per vertex: True when it lies on an edge that only one face uses.</summary>
         Public Function GetNakedEdgePointStatus() As Boolean()
             Dim uses As New Dictionary(Of Long, Integer)
@@ -214,12 +201,6 @@ Namespace Rhino.Geometry.Collections
         Public ReadOnly Property Count As Integer
             Get
                 Return L.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(i As Integer) As Vector3f
-            Get
-                Return L(i)
             End Get
         End Property
 

@@ -37,13 +37,6 @@ Namespace Rhino.Geometry
         Public Function GetBoundingBox(accurate As Boolean) As BoundingBox
             Return New Sphere(c, r).GetBoundingBox()
         End Function
-
-        ''' <summary>Moves the centre; the radius takes the mean scale of the three axes.</summary>
-        Public Function Transform(xform As Rhino.Geometry.Transform) As Boolean
-            r *= ((xform * Vector3d.XAxis).Length + (xform * Vector3d.YAxis).Length + (xform * Vector3d.ZAxis).Length) / 3
-            c = xform * c
-            Return True
-        End Function
     End Class
 
 End Namespace

@@ -70,9 +70,5 @@ Namespace Rhino.Geometry
             Next
             Return pc
         End Function
-
-        Public Overrides Function GetLength() As Double
-            Return m_segments.Sum(Function(s) s.GetLength())
-        End Function
     End Class
 End Namespace

@@ -24,12 +24,6 @@ Namespace Rhino.Geometry
             End Get
         End Property
 
-        Public ReadOnly Property IsValid As Boolean
-            Get
-                Return Count >= 2 AndAlso m_items.All(Function(p) p.IsValid) AndAlso Length > 0
-            End Get
-        End Property
-
         Public ReadOnly Property SegmentCount As Integer
             Get
                 Return Math.Max(0, Count - 1)
@@ -40,16 +34,6 @@ Namespace Rhino.Geometry
             Return New Line(Me(index), Me(index + 1))
         End Function
 
-        Public ReadOnly Property Length As Double
-            Get
-                Dim s = 0.0
-                For i = 1 To Count - 1
-                    s += Me(i - 1).DistanceTo(Me(i))
-                Next
-                Return s
-            End Get
-        End Property
-
         ''' <summary>Drops points within tolerance of the previous kept one (the last point always stays).</summary>
         Public Function DeleteShortSegments(tolerance As Double) As Integer
             If Count < 2 Then Return 0
@@ -57,8 +41,8 @@ Namespace Rhino.Geometry
             For i = 1 To Count - 1
                 If Me(i).DistanceTo(kept(kept.Count - 1)) > tolerance Then
                     kept.Add(Me(i))
-                ElseIf i = Count - 1 AndAlso kept.Count > 1 Then
-                    kept(kept.Count - 1) = Me(i)
+                ElseIf i = Count - 1 Then
+                    If kept.Count > 1 Then kept(kept.Count - 1) = Me(i) Else kept.Add(Me(i))
                 End If
             Next
             Dim removed = Count - kept.Count

@@ -36,9 +36,5 @@ Namespace Rhino.Geometry
         Public Function Corner(index As Integer) As Point3d
             Return Plane.PointAt(If(index = 1 OrElse index = 2, X.T1, X.T0), If(index >= 2, Y.T1, Y.T0))
         End Function
-
-        Public Function ToPolyline() As Polyline
-            Return New Polyline({Corner(0), Corner(1), Corner(2), Corner(3), Corner(0)})
-        End Function
     End Structure
 End Namespace

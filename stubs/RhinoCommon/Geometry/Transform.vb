@@ -26,7 +26,6 @@ Namespace Rhino.Geometry
         End Function
 
         Public Shared ReadOnly Identity As Transform = Diagonal(1)
-        Public Shared ReadOnly ZeroTransformation As Transform = Diagonal(0)
         Public Shared ReadOnly Unset As New Transform With {.m = Enumerable.Repeat(RhinoMath.UnsetValue, 16).ToArray()}
 
         Public ReadOnly Property IsValid As Boolean
@@ -34,12 +33,6 @@ Namespace Rhino.Geometry
                 Return m Is Nothing OrElse m.All(AddressOf RhinoMath.IsValidDouble)
             End Get
         End Property
-
-        Public Shared Function Translation(motion As Vector3d) As Transform
-            Dim t = Identity
-            t(0, 3) = motion.X : t(1, 3) = motion.Y : t(2, 3) = motion.Z
-            Return t
-        End Function
 
         Public Shared Function PlanarProjection(plane As Plane) As Transform
             Dim n = plane.ZAxis

@@ -52,10 +52,6 @@ Namespace Rhino.Geometry
             Return True
         End Function
 
-        Public Sub Transform(xform As Rhino.Geometry.Transform)
-            Set3(xform * Me)
-        End Sub
-
         Private Sub Set3(v As Vector3d)
             X = v.X : Y = v.Y : Z = v.Z
         End Sub

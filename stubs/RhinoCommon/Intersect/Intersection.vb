@@ -33,7 +33,7 @@ Namespace Rhino.Geometry.Intersect
             Dim la = TryCast(curveA, LineCurve)
             If la IsNot Nothing AndAlso curveB IsNot Nothing Then
                 tolerance = Math.Max(tolerance, RhinoMath.ZeroTolerance)
-                Pieces(curveB, Function(t) t, la.Line, tolerance, events)
+                Pieces(curveB, la.Line, tolerance, events)
                 events.Sort(Function(x, y) x.ParameterA.CompareTo(y.ParameterA))
                 ' A hit at a shared vertex is found twice.
                 For i = events.Count - 1 To 1 Step -1
@@ -44,44 +44,40 @@ Namespace Rhino.Geometry.Intersect
             Return New CurveIntersections(events)
         End Function
 
-        ' map: a piece's own parameter to c's.
-        Private Shared Sub Pieces(c As Curve, map As Func(Of Double, Double), a As Line, tol As Double, events As List(Of IntersectionEvent))
+        Private Shared Sub Pieces(c As Curve, a As Line, tol As Double, events As List(Of IntersectionEvent))
             If TypeOf c Is LineCurve Then
-                Dim b = DirectCast(c, LineCurve).Line, l = b.Length
-                LineLine(a, b, tol, Function(s) map(s * l), events)
+                LineLine(a, DirectCast(c, LineCurve).Line, tol, events)
             ElseIf TypeOf c Is PolylineCurve Then
                 Dim pl = DirectCast(c, PolylineCurve).ToPolyline()
                 For i = 0 To pl.SegmentCount - 1
-                    Dim k = i
-                    LineLine(a, pl.SegmentAt(i), tol, Function(s) map(k + s), events)
+                    LineLine(a, pl.SegmentAt(i), tol, events)
                 Next
             ElseIf TypeOf c Is ArcCurve Then
-                LineArc(a, DirectCast(c, ArcCurve).Arc, tol, map, events)
+                LineArc(a, DirectCast(c, ArcCurve).Arc, tol, events)
             ElseIf TypeOf c Is PolyCurve Then
                 Dim pc = DirectCast(c, PolyCurve)
                 For i = 0 To pc.SegmentCount - 1
-                    Dim k = i, d = pc.SegmentCurve(i).Domain
-                    Pieces(pc.SegmentCurve(i), Function(t) map(k + d.NormalizedParameterAt(t)), a, tol, events)
+                    Pieces(pc.SegmentCurve(i), a, tol, events)
                 Next
             End If
         End Sub
 
-        Private Shared Sub AddHit(a As Line, s As Double, b As Line, t As Double, tol As Double, mapB As Func(Of Double, Double), events As List(Of IntersectionEvent))
+        Private Shared Sub AddHit(a As Line, s As Double, b As Line, t As Double, tol As Double, events As List(Of IntersectionEvent))
             Dim la = a.Length, lb = b.Length
             If s * la < -tol OrElse (s - 1) * la > tol OrElse t * lb < -tol OrElse (t - 1) * lb > tol Then Return
             s = Math.Max(0, Math.Min(1, s)) : t = Math.Max(0, Math.Min(1, t))
             Dim pa = a.PointAt(s), pb = b.PointAt(t)
             If pa.DistanceTo(pb) > tol Then Return
-            events.Add(New IntersectionEvent With {.ParameterA = s * la, .ParameterB = mapB(t), .PointA = pa, .PointB = pb})
+            events.Add(New IntersectionEvent With {.ParameterA = s * la, .PointA = pa, .PointB = pb})
         End Sub
 
-        Private Shared Sub LineLine(a As Line, b As Line, tol As Double, mapB As Func(Of Double, Double), events As List(Of IntersectionEvent))
+        Private Shared Sub LineLine(a As Line, b As Line, tol As Double, events As List(Of IntersectionEvent))
             Dim d = a.Direction, e = b.Direction, w = a.From - b.From
             Dim dd = d * d, de = d * e, ee = e * e
             If dd = 0 OrElse ee = 0 Then Return
             Dim den = dd * ee - de * de
             If den > RhinoMath.ZeroTolerance * dd * ee Then
-                AddHit(a, (de * (e * w) - ee * (d * w)) / den, b, (dd * (e * w) - de * (d * w)) / den, tol, mapB, events)
+                AddHit(a, (de * (e * w) - ee * (d * w)) / den, b, (dd * (e * w) - de * (d * w)) / den, tol, events)
                 Return
             End If
             ' Parallel: the ends of a collinear overlap.
@@ -89,11 +85,11 @@ Namespace Rhino.Geometry.Intersect
             If a.PointAt(s0).DistanceTo(b.From) > tol Then Return
             Dim lo = Math.Max(0, Math.Min(s0, s1)), hi = Math.Min(1, Math.Max(s0, s1))
             For Each s In If(hi - lo > RhinoMath.ZeroTolerance, {lo, hi}, {lo})
-                AddHit(a, s, b, b.ClosestParameter(a.PointAt(s)), tol, mapB, events)
+                AddHit(a, s, b, b.ClosestParameter(a.PointAt(s)), tol, events)
             Next
         End Sub
 
-        Private Shared Sub LineArc(a As Line, arc As Arc, tol As Double, mapB As Func(Of Double, Double), events As List(Of IntersectionEvent))
+        Private Shared Sub LineArc(a As Line, arc As Arc, tol As Double, events As List(Of IntersectionEvent))
             If Not arc.IsValid Then Return
             Dim pl = arc.Plane, r = arc.Radius, h0 = pl.DistanceTo(a.From), h1 = pl.DistanceTo(a.To)
             Dim ss As New List(Of Double)()
@@ -116,15 +112,13 @@ Namespace Rhino.Geometry.Intersect
                 If th > arc.Angle AndAlso (2 * Math.PI - th) * r <= tol Then th -= 2 * Math.PI ' just before the start
                 Dim t = Math.Max(0, Math.Min(arc.Angle, th)), pb = arc.PointAt(t), sa = s * a.Length
                 If Math.Abs(th - t) * r > tol OrElse sa < -tol OrElse sa > a.Length + tol OrElse p.DistanceTo(pb) > tol Then Continue For
-                events.Add(New IntersectionEvent With {.ParameterA = Math.Max(0, Math.Min(a.Length, sa)), .ParameterB = mapB(t), .PointA = p, .PointB = pb})
+                events.Add(New IntersectionEvent With {.ParameterA = Math.Max(0, Math.Min(a.Length, sa)), .PointA = p, .PointB = pb})
             Next
         End Sub
     End Class
 
     ''' <summary>Count is 0 on a miss.</summary>
     Public Class CurveIntersections
-        Implements IEnumerable(Of IntersectionEvent)
-
         Private ReadOnly m_events As List(Of IntersectionEvent)
 
         Friend Sub New(events As List(Of IntersectionEvent))
@@ -142,19 +136,10 @@ Namespace Rhino.Geometry.Intersect
                 Return m_events(index)
             End Get
         End Property
-
-        Public Function GetEnumerator() As IEnumerator(Of IntersectionEvent) Implements IEnumerable(Of IntersectionEvent).GetEnumerator
-            Return m_events.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return m_events.GetEnumerator()
-        End Function
     End Class
 
     Public Class IntersectionEvent
         Public Property ParameterA As Double
-        Public Property ParameterB As Double
         Public Property PointA As Point3d
         Public Property PointB As Point3d
     End Class

@@ -9,18 +9,6 @@ Namespace Grasshopper.Kernel.Data
             m_indices = If(indices, New Integer() {}).ToArray()
         End Sub
 
-        Public ReadOnly Property Indices As Integer()
-            Get
-                Return m_indices.ToArray()
-            End Get
-        End Property
-
-        Public ReadOnly Property Length As Integer
-            Get
-                Return m_indices.Length
-            End Get
-        End Property
-
         Public Function Dimension(level As Integer) As Integer
             Return m_indices(level)
         End Function
@@ -38,7 +26,7 @@ Namespace Grasshopper.Kernel.Data
         Public Overrides Function GetHashCode() As Integer
             Dim h As Integer = 17
             For Each i In m_indices
-                h = h * 31 + i
+                h = CInt((h * 31L + i) And Integer.MaxValue)
             Next
             Return h
         End Function

@@ -6,7 +6,6 @@ Namespace Grasshopper.Kernel.Types
     ''' <summary>A value as the host carries it through parameters.</summary>
     Public Interface IGH_Goo
         ReadOnly Property TypeName As String
-        ReadOnly Property IsValid As Boolean
         ''' <summary>The plain value inside, e.g. a Point3d for a GH_Point.</summary>
         Function ScriptVariable() As Object
         ''' <summary>A copy; geometry held by reference is duplicated as well.</summary>
@@ -31,16 +30,6 @@ Namespace Grasshopper.Kernel.Types
         Public ReadOnly Property TypeName As String Implements IGH_Goo.TypeName
             Get
                 Return Me.GetType().Name.Substring(3)
-            End Get
-        End Property
-
-        ''' <summary>False for no value, else the value's own IsValid where it has one.</summary>
-        Public ReadOnly Property IsValid As Boolean Implements IGH_Goo.IsValid
-            Get
-                Dim v As Object = Value
-                If v Is Nothing Then Return False
-                Dim p = v.GetType().GetProperty("IsValid", GetType(Boolean))
-                Return p Is Nothing OrElse CBool(p.GetValue(v))
             End Get
         End Property
 
