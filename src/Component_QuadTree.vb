@@ -49,7 +49,7 @@ Public Class Component_QuadTree
         '__________________________________________________ Input
         Dim point_list As New List(Of GH_Point)
         ' The GetData result below is not checked; if no value arrives, Plane.Unset goes to the
-        ' mapping and to both leaf actions.
+        ' mapping, which hands the best-fit plane back for both leaf actions.
         Dim base_plane As Plane = Plane.Unset
 
         If Not DA.GetDataList(0, point_list) Then Return

@@ -16,14 +16,15 @@ Public NotInheritable Class TwoDUtil
 
     ''' <summary>
     ''' Node2 holds the point's (u, v) in the plane. An invalid plane means the best-fit plane of
-    ''' the points. toPlane maps world to plane coordinates, toWorld maps them back.
+    ''' the points, and plane comes back as that fitted plane. toPlane maps world to plane
+    ''' coordinates, toWorld maps them back.
     ''' </summary>
-    Public Shared Function MapPointsToPlane(ByVal points As List(Of GH_Point), ByVal plane As Plane, ByRef toPlane As Transform, ByRef toWorld As Transform, ByRef nodes As Node2List) As Boolean
+    Public Shared Function MapPointsToPlane(ByVal points As List(Of GH_Point), ByRef plane As Plane, ByRef toPlane As Transform, ByRef toWorld As Transform, ByRef nodes As Node2List) As Boolean
         nodes = ToNode2List(Map(Wrap(points), plane, toPlane, toWorld))
         Return nodes IsNot Nothing
     End Function
 
-    Public Shared Function MapPointsToPlane(ByVal points As List(Of Point3d), ByVal plane As Plane, ByRef toPlane As Transform, ByRef toWorld As Transform, ByRef nodes As Node2List) As Boolean
+    Public Shared Function MapPointsToPlane(ByVal points As List(Of Point3d), ByRef plane As Plane, ByRef toPlane As Transform, ByRef toWorld As Transform, ByRef nodes As Node2List) As Boolean
         Dim list As List(Of Point3d?) = Nothing
         If points IsNot Nothing Then list = points.Select(Function(p) If(p.IsValid, CType(p, Point3d?), Nothing)).ToList()
         nodes = ToNode2List(Map(list, plane, toPlane, toWorld))
@@ -33,7 +34,7 @@ Public NotInheritable Class TwoDUtil
     ''' <summary>
     ''' Node3 holds the point's coordinates in the plane's frame (world coordinates for WorldXY).
     ''' </summary>
-    Public Shared Function MapPointsToPlane(ByVal points As List(Of GH_Point), ByVal plane As Plane, ByRef toPlane As Transform, ByRef toWorld As Transform, ByRef nodes As Node3List) As Boolean
+    Public Shared Function MapPointsToPlane(ByVal points As List(Of GH_Point), ByRef plane As Plane, ByRef toPlane As Transform, ByRef toWorld As Transform, ByRef nodes As Node3List) As Boolean
         Dim mapped As List(Of Point3d?) = Map(Wrap(points), plane, toPlane, toWorld)
         nodes = Nothing
         If mapped Is Nothing Then Return False
@@ -64,7 +65,7 @@ Public NotInheritable Class TwoDUtil
     ''' The points in the plane's frame (Nothing stays Nothing), or Nothing with LastError set when
     ''' there is no point or no plane can be fitted.
     ''' </summary>
-    Private Shared Function Map(ByVal points As List(Of Point3d?), ByVal pl As Plane, ByRef toPlane As Transform, ByRef toWorld As Transform) As List(Of Point3d?)
+    Private Shared Function Map(ByVal points As List(Of Point3d?), ByRef pl As Plane, ByRef toPlane As Transform, ByRef toWorld As Transform) As List(Of Point3d?)
         Dim valid As New List(Of Point3d)
         If points IsNot Nothing Then valid.AddRange(points.Where(Function(p) p.HasValue).Select(Function(p) p.Value))
         If valid.Count = 0 Then

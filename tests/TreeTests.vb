@@ -149,4 +149,28 @@ Public Class TreeTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub NullPlaneItemGivesTheBestFitPlaneToHullAndQuadTree()
+        Dim pl As New Plane(New Point3d(1, 2, 3), New Vector3d(1, 0, 0), New Vector3d(0, 0.5, Math.Sqrt(0.75)))
+        Dim pts = {pl.PointAt(0, 0), pl.PointAt(4, 0.5), pl.PointAt(3.5, 4), pl.PointAt(0.2, 3), pl.PointAt(2, 2), pl.PointAt(1, 3), pl.PointAt(3, 1)}.ToList()
+        Dim hull As GH_Component = Run(New Component_ConvexHull(), pts), quad As GH_Component = Run(New Component_QuadTree(), pts, Nothing, False, 1)
+        For Each comp In {hull, quad}
+            comp.Params.Input(1).AddVolatileData(New GH_Path(0), 0, Nothing)
+            comp.ExpireSolution(True)
+        Next
+        Dim h As Polyline = Value(Of PolylineCurve)(hull, 0).ToPolyline(), hz As Polyline = Value(Of PolylineCurve)(hull, 1).ToPolyline()
+        Assert.True(h.IsClosed AndAlso h.Count = 5 AndAlso h.Zip(hz, Function(a, b) Near(a, b)).All(Function(ok) ok))
+        Dim leaves = Values(quad, 0).Cast(Of PolylineCurve)().ToList()
+        Assert.True(leaves.Count >= 7 AndAlso leaves.All(Function(c) Enumerable.Range(0, 5).All(Function(i) Math.Abs(pl.DistanceTo(c.Point(i))) < 0.000000001)))
+        Dim inLeaf = Function(c As PolylineCurve, p As Point3d) As Boolean
+                         Dim e1 = c.Point(1) - c.Point(0), e2 = c.Point(3) - c.Point(0), d = p - c.Point(0)
+                         Return {d * e1 / e1.SquareLength, d * e2 / e2.SquareLength}.All(Function(s) s > -0.000000001 AndAlso s < 1.000000001)
+                     End Function
+        Dim points = quad.Params.Output(1).VolatileData
+        Assert.All(points.Paths, Sub(path) Assert.Contains(leaves, Function(c) points.Branch(path).Cast(Of GH_Point)().All(Function(g) inLeaf(c, g.Value))))
+        Dim got = points.AllData(True).Cast(Of GH_Point)().Select(Function(g) g.Value).ToList()
+        Assert.Equal(pts.Count, got.Count)
+        Assert.All(pts, Sub(p) Assert.Single(got, Function(q) Near(p, q)))
+    End Sub
+
 End Class
