@@ -107,9 +107,11 @@ Public Class Component_PlanarVoronoi_OBSOLETE
             ' The box is cut by the plane, and the outline of that section becomes the
             ' boundary.
             nl_boundary = BoxPlaneBoundary(box.Value, plane)
+            If nl_boundary.Count < 3 Then nl_boundary = Nothing
         End If
 
-        ' Without a box, the points' bounding rectangle is the boundary. Its corners are
+        ' Without a box, or when the plane cuts the box in fewer than three hull corners, the
+        ' points' bounding rectangle is the boundary. Its corners are
         ' appended in the order (min,min), (max,min), (max,max), (min,max) so they run around
         ' the rectangle.
         If (nl_boundary Is Nothing) Then

@@ -103,10 +103,11 @@ Public Class Component_VoronoiCell
         If boxGoo IsNot Nothing Then
             _bbox = boxGoo.Value
         Else
-            ' Built from the neighbours only. The seed is not added to this box.
+            ' Built from the neighbours and the seed, so the seed's cell lies inside the box.
             Dim pts As New Point3dList(neighbours)
+            pts.Add(seed)
             _bbox = New Box(pts.BoundingBox)
-            ' Coplanar neighbours or a single neighbour give a zero-volume box. It is inflated
+            ' Points that all share one coordinate give a zero-volume box. It is inflated
             ' by 0.01 per axis so there is a volume left to cut.
             If _bbox.Volume = 0.0 Then _
                 _bbox.Inflate(0.01, 0.01, 0.01)

@@ -459,9 +459,10 @@ Public Class Component_RecursivePlanarVoronoi
             ' Input i writes to output i - 1. For example, G1 at input 1 fills D1 at output 0.
             AddCells(DA, localCells, unmap, i - 1)
 
-            ' The cells of this generation become the parents of the next one. If every local
-            ' solve failed, the list is empty and all later generations produce empty outputs.
-            voronoiGroup = localCells
+            ' The cells of this generation, less any null cell, become the parents of the next
+            ' one. If every local solve failed, the list is empty and all later generations
+            ' produce empty outputs.
+            voronoiGroup = localCells.FindAll(Function(cel) cel IsNot Nothing)
         Next
 
 

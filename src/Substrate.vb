@@ -76,7 +76,8 @@ Partial Public Class Component_Substrate
 			Next
 
 
-			While roads.Count < m_N
+			' With no base road there is nothing to branch from, and no roads are returned.
+			While roads.Count > 0 AndAlso roads.Count < m_N
 				' Exponentiation binds before multiplication, so this is Count * r², which favours
 				' earlier roads. Convert.ToInt32 rounds half to even, so the result can equal
 				' Count, and the clamp below is needed.

@@ -75,6 +75,9 @@ Public Class SubstrateTests
         Assert.Equal(30, lines.Count)
         Assert.True(Math.Abs(lines(0).Direction.Y) < Tol)
         Assert.All(lines, Sub(ln) Assert.True(Math.Abs(ln.Direction.X) < Tol OrElse Math.Abs(ln.Direction.Y) < Tol))
+
+        Dim bare As New Component_Substrate.Substrate() With {.m_x = Border.X, .m_y = Border.Y, .m_N = 5}
+        Assert.Empty(bare.Create())
     End Sub
 
     <Fact>

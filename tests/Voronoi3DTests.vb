@@ -104,12 +104,12 @@ Public Class Voronoi3DTests
         Near(bb.Min, pts(0))
         Near(bb.Max, pts(1))
 
-        ' The seed is not in the cell's box: a cell beyond the neighbours stops at their bounds, or is empty.
+        ' The seed is in the cell's box: a cell beyond the neighbours reaches past their bounds to the seed.
         Dim cell = Value(Of Brep)(Run(New Component_VoronoiCell(), P(2, 2, 3), {P(0, 0, 0), P(4, 4, 2)}.ToList(), Nothing), 0)
-        Assert.Equal(2, cell.GetBoundingBox(True).Max.Z, 9)
-        Dim vc = Run(New Component_VoronoiCell(), P(0, 0, 0), {P(10, 0, 0)}.ToList(), Nothing)
-        Assert.Contains("Voronoi cell is empty", Messages(vc, GH_RuntimeMessageLevel.Error))
-        Assert.Empty(Values(vc, 0))
+        Assert.Equal(3, cell.GetBoundingBox(True).Max.Z, 9)
+        bb = Bounds(Breps(Run(New Component_VoronoiCell(), P(0, 0, 0), {P(10, 0, 0)}.ToList(), Nothing)))
+        Near(bb.Min, P(-0.01, -0.01, -0.01))
+        Near(bb.Max, P(5, 0.01, 0.01))
     End Sub
 
 End Class

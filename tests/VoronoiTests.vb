@@ -106,6 +106,9 @@ Public Class VoronoiTests
         Dim pts = Scatter(pl, 6, 4, 2)
         Dim comp = Run(New Component_PlanarVoronoi_OBSOLETE(), pts, Nothing, box, pl)
         AssertTiles(Cells(comp, 0, pl), Sites(pts, pl), Sites({box.PointAt(0, 0, 1), box.PointAt(1, 0, 1), box.PointAt(1, 1, 0), box.PointAt(0, 1, 0)}, pl))
+        ' A box that the plane misses leaves the points' bounding rectangle as the boundary.
+        Run(comp, pts, Nothing, New Box(pl, New Interval(-5, 5), New Interval(-5, 5), New Interval(1, 2)), pl)
+        AssertTiles(Cells(comp, 0, pl), Sites(pts, pl), Frame(Sites(pts, pl)))
     End Sub
 
     <Fact>
