@@ -61,9 +61,9 @@ Public Class Component_Connectivity
         End If
 
         '2/ Planarize
-        Dim p2w, w2p As New Transform()
+        Dim w2p, p2w As New Transform()
         Dim nodes As Node2List = Nothing
-        If Not TwoDUtil.MapPointsToPlane(pts, basePlane, p2w, w2p, nodes) Then
+        If Not TwoDUtil.MapPointsToPlane(pts, basePlane, w2p, p2w, nodes) Then
             AddRuntimeMessage(GH_RuntimeMessageLevel.Error, TwoDUtil.LastError)
             Return
         End If

@@ -57,9 +57,9 @@ Public Class Component_Delaunay
         End If
 
         '2/ Planarize
-        Dim p2w As Transform = Transform.Unset, w2p As Transform = Transform.Unset
+        Dim w2p As Transform = Transform.Unset, p2w As Transform = Transform.Unset
         Dim nodes As Node2List = Nothing
-        If Not TwoDUtil.MapPointsToPlane(pts, basePlane, p2w, w2p, nodes) Then
+        If Not TwoDUtil.MapPointsToPlane(pts, basePlane, w2p, p2w, nodes) Then
             AddRuntimeMessage(GH_RuntimeMessageLevel.Error, TwoDUtil.LastError)
             Return
         End If

@@ -202,8 +202,8 @@ Public Class Component_PlanarVoronoi
     Public Shared Function RectanglePlaneBoundary(ByVal bounds As Rectangle3d, ByVal plane As Plane) As Node2List
         ' Special case for rectangle-plane intersection
 
-        Dim nl_rvm As New Node2List()
-        nl_rvm.Capacity = 4
+        Dim nl_outline As New Node2List()
+        nl_outline.Capacity = 4
 
         ' Corner(0) to Corner(3) run around the rectangle, so appending them in index order
         ' yields a loop with no hull step.
@@ -213,10 +213,10 @@ Public Class Component_PlanarVoronoi
 
             plane.ClosestParameter(bounds.Corner(i), u, v)
 
-            nl_rvm.Append(New Node2(u, v))
+            nl_outline.Append(New Node2(u, v))
         Next
 
-        Return nl_rvm
+        Return nl_outline
     End Function
 
     Private Sub UpdateMessage()

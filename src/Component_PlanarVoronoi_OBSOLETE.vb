@@ -252,13 +252,13 @@ Public Class Component_PlanarVoronoi_OBSOLETE
         ' polygon.
         Call Grasshopper.Kernel.Geometry.ConvexHull.Solver.Compute(nl_candidates, ch_indices)
 
-        Dim nl_rvm As New Grasshopper.Kernel.Geometry.Node2List()
+        Dim nl_outline As New Grasshopper.Kernel.Geometry.Node2List()
 
         For i As Integer = 0 To ch_indices.Count - 1
-            Call nl_rvm.Append(nl_candidates.Node(ch_indices(i)))
+            Call nl_outline.Append(nl_candidates.Node(ch_indices(i)))
         Next
 
-        Return nl_rvm
+        Return nl_outline
     End Function
 
     Private Sub UpdateMessage()
