@@ -209,9 +209,8 @@ Public Class Component_FacetDome
             If Not Rhino.Geometry.Intersect.Intersection.PlanePlane( _
                         Plane.WorldXY, p2, cut) Then Continue For
 
-            Dim from As Point3d = cut.From
             ' The intersection lies in world XY, so dropping Z loses nothing.
-            Dim l2 As New Line2(from.X, cut.From.Y, cut.To.X, cut.To.Y)
+            Dim l2 As New Line2(cut.From.X, cut.From.Y, cut.To.X, cut.To.Y)
             c2.Slice(l2)
         Next
         Dim crv As Curve = Nothing

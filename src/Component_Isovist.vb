@@ -74,7 +74,6 @@ Public Class Component_Isovist
         End If
 
         'Code
-        Dim tol As Double = GH_Component.DocumentTolerance()
         Dim outPts As New List(Of Point3d)
         Dim outDist As New List(Of Double)
         Dim outIndices As New List(Of Integer)

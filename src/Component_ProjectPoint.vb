@@ -94,7 +94,7 @@ Public Class Component_ProjectPoint
                     Dim s As String = String.Format("Geometry of type {0} is not supported", l(i).TypeName)
                     ' One warning per unsupported type, however many items share it.
                     If Not warn.Contains(s) Then
-                        warn.Add(String.Format("Geometry of type {0} is not supported", l(i).TypeName))
+                        warn.Add(s)
                     End If
                 Case Else
                     Continue For

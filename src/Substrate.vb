@@ -522,7 +522,7 @@ Partial Public Class Component_Substrate
 					Dim t0 As Double
 					Dim t1 As Double
 					Dim rc As Grasshopper.Kernel.Geometry.LineX = Grasshopper.Kernel.Geometry.Line2.Intersect(ln, rd.m_line, t0, t1)
-					If rc <> CType(3, Grasshopper.Kernel.Geometry.LineX) OrElse t1 < 0 Then
+					If rc <> Grasshopper.Kernel.Geometry.LineX.Point OrElse t1 < 0 Then
 						Continue For
 					End If
 					' Only hits within the other road count. Hits at or past the current end of ln
