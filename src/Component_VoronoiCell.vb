@@ -57,7 +57,7 @@ Public Class Component_VoronoiCell
         pManager.AddPointParameter("Neighbours", "N", "Neighbour points", GH_ParamAccess.list)
         pManager.AddBoxParameter("Box", "B", "Optional cell boundary", GH_ParamAccess.item)
 
-        ' Without a box the cell is clipped to the bounding box of the neighbours.
+        ' Without a box the cell is clipped to the bounding box of the neighbours and the seed.
         pManager.Param(2).Optional = True
     End Sub
 
